@@ -105,7 +105,7 @@ Public Class Build5whyTreeClass
             header.Orientation = Orientation.Horizontal
             Dim Pimage0 As New Image()
             Pimage0.Source = New BitmapImage(
-   New Uri("pack://application:,,/Images/WhyArrow1.jpg"))
+   New Uri("pack://application:,,,/Images/WhyArrow1.jpg"))
             Pimage0.Width = width
             Pimage0.Height = width
             Dim Tb0 As New TextBlock
@@ -121,7 +121,7 @@ Public Class Build5whyTreeClass
             header1.Orientation = Orientation.Horizontal
             Dim Pimage1 As New Image()
             Pimage1.Source = New BitmapImage(
-   New Uri("pack://application:,,/Images/WhyArrow1.jpg"))
+   New Uri("pack://application:,,,/Images/WhyArrow1.jpg"))
             Pimage1.Width = width
             Pimage1.Height = width
             Dim Tb1 As New TextBlock
@@ -138,7 +138,7 @@ Public Class Build5whyTreeClass
             header2.Orientation = Orientation.Horizontal
             Dim Pimage2 As New Image()
             Pimage2.Source = New BitmapImage(
-   New Uri("pack://application:,,/Images/WhyArrow1.jpg"))
+   New Uri("pack://application:,,,/Images/WhyArrow1.jpg"))
             Pimage2.Width = width
             Pimage2.Height = width
             Dim Tb2 As New TextBlock
@@ -155,7 +155,7 @@ Public Class Build5whyTreeClass
             header3.Orientation = Orientation.Horizontal
             Dim Pimage3 As New Image()
             Pimage3.Source = New BitmapImage(
-   New Uri("pack://application:,,/Images/WhyArrow1.jpg"))
+   New Uri("pack://application:,,,/Images/WhyArrow1.jpg"))
             Pimage3.Width = width
             Pimage3.Height = width
             Dim Tb3 As New TextBlock
@@ -172,7 +172,7 @@ Public Class Build5whyTreeClass
             header4.Orientation = Orientation.Horizontal
             Dim Pimage4 As New Image()
             Pimage4.Source = New BitmapImage(
-   New Uri("pack://application:,,/Images/WhyArrow1.jpg"))
+   New Uri("pack://application:,,,/Images/WhyArrow1.jpg"))
             Pimage4.Width = width
             Pimage4.Height = width
             Dim Tb4 As New TextBlock
@@ -252,7 +252,7 @@ Public Class Build5whyTreeClass
                     If sender.tag = fam.Tag Then
                         ' A family edit passes an empty member name; a member edit passes the
                         ' family name and the member name.
-                        Dim X As New g("FiveWhyEditButton", fam.CategoryName, fam.Tag, fam.Name, "", fam.Weight, fam.Action,
+                        Dim X As New DataPanelWindow("FiveWhyEditButton", fam.CategoryName, fam.Tag, fam.Name, "", fam.Weight, fam.Action,
                      fam.CorrectiveAction, fam.StartDate, fam.CaImplementedDate, fam.CloseDate, fam.Owner, fam.Status,
                      fam.Mark, fam.Priority, fam.WhyList, fam.CaDescription, fam.CaResponsible, fam.CauseMechanism, fam.CauseMechanismImage)
                         X.ShowDialog()
@@ -261,7 +261,7 @@ Public Class Build5whyTreeClass
 
                         For Each Member As FamilyMember In fam.Members
                             If sender.tag = Member.Tag Then
-                                Dim X As New g("FiveWhyEditButton", Member.CategoryName, Member.Tag, fam.Name, Member.Name, Member.Weight, Member.Action,
+                                Dim X As New DataPanelWindow("FiveWhyEditButton", Member.CategoryName, Member.Tag, fam.Name, Member.Name, Member.Weight, Member.Action,
                         Member.CorrectiveAction, Member.StartDate, Member.CaImplementedDate, Member.CloseDate, Member.Owner, Member.Status,
                         Member.Mark, Member.Priority, Member.WhyList, Member.CaDescription, Member.CaResponsible, Member.CauseMechanism, Member.CauseMechanismImage)
                                 X.ShowDialog()

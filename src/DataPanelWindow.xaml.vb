@@ -692,7 +692,7 @@ Public Class DataPanelWindow
             MyOpenFileDialog.ShowDialog()
             ' Cancelling the file dialog leaves FileName empty.
             If MyOpenFileDialog.FileName = "" Then Exit Sub
-            If File.Exists(ProjectDir & "\" & MyOpenFileDialog.SafeFileName) Then
+            If IO.File.Exists(ProjectDir & "\" & MyOpenFileDialog.SafeFileName) Then
                 Dim MyDialog As New MessageWindow("ProjectImageAddErr1", "")
                 MyDialog.ShowDialog()
                 Exit Sub
@@ -705,7 +705,7 @@ Public Class DataPanelWindow
             ' pump.jpg". The existence check above tests only the unprefixed name.
             Dim ItemNo As String = "_mech_" & CauseImg.Count & " " & MyOpenFileDialog.SafeFileName
 
-            File.Copy(MyOpenFileDialog.FileName, ProjectDir & "\" & ItemNo)
+            IO.File.Copy(MyOpenFileDialog.FileName, ProjectDir & "\" & ItemNo)
 
             Dim myitems As BitmapImage = New BitmapImage
             myitems.BeginInit()
@@ -796,7 +796,7 @@ Public Class DataPanelWindow
             Select Case FiveWhyTab.SelectedItem.name
                 Case "RootCauseMechanismTab"
                     Dim PictureDir As String = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & CauseMechImageNameLabel.Content
-                    If Not File.Exists(PictureDir) Then
+                    If Not IO.File.Exists(PictureDir) Then
                         ' If the stored picture file no longer exists, the name is cleared. Saving
                         ' afterwards then writes an empty image name to the cause.
                         Me.CauseMechImageNameLabel.Content = ""

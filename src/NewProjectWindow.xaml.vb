@@ -38,7 +38,7 @@ Partial Public Class NewProjectWindow
             MainWindow.Directories.Clear()
             TreeViewLoadProjects.ItemsSource = MainWindow.Directories
 
-            For Each dir In Directory.EnumerateDirectories(MainWindow.AppPath & "\Projects")
+            For Each dir As String In Directory.EnumerateDirectories(MainWindow.AppPath & "\Projects")
                 ' The name is the text after the last backslash, e.g. "...\Projects\Work" gives
                 ' "Work".
                 Dim newdir As New Folder With {.Name = dir.Substring(dir.LastIndexOf("\") + 1, dir.Length - dir.LastIndexOf("\") - 1),
@@ -72,7 +72,7 @@ Partial Public Class NewProjectWindow
 
             dirr = False
 
-            For Each dir In Directory.EnumerateDirectories(MainWindow.AppPath & "\Projects")
+            For Each dir As String In Directory.EnumerateDirectories(MainWindow.AppPath & "\Projects")
                 For Each files In Directory.EnumerateFiles(dir, "*.ish")
                     Dim fileName = files.Substring(files.LastIndexOf("\") + 1, files.Length - files.LastIndexOf("\") - 1)
                     ' Case-insensitive and across every folder, so "plan" is taken if "PLAN.ish"
@@ -102,7 +102,7 @@ Partial Public Class NewProjectWindow
         ' ResultTemplatePath to "".
         TemplateComboBox.Items.Add(New Controls.ComboBoxItem With {.Content = "", .Tag = ""})
 
-        For Each Template In files
+        For Each Template As String In files
             Dim TemplateName = Template.Substring(Template.LastIndexOf("\") + 1, Template.Length - Template.LastIndexOf("\") - 1)
 
             TemplateComboBox.Items.Add(New Controls.ComboBoxItem With {.Content = TemplateName, .Tag = Template})

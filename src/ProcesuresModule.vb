@@ -140,7 +140,7 @@ Module ProcesuresModule
     ''' <summary>
     ''' Saves only when the dialog's Result is exactly "OK".
     ''' </summary>
-    Private Sub SaveButton_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+    Friend Sub SaveButton_Click(sender As Object, e As System.Windows.RoutedEventArgs)
         Try
 
             Dim mywindow As MainWindow = CType(Application.Current.Windows(0), MainWindow)

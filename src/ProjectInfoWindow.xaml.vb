@@ -152,7 +152,7 @@ Public Class ProjectInfoWindow
                 Return
             End If
             Dim MyFile As String = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & ProjectImagesDataGrid.SelectedItem
-            If File.Exists(MyFile) = False Then
+            If IO.File.Exists(MyFile) = False Then
                 Return
             End If
             Dim MyBitmap As New BitmapImage()
@@ -184,7 +184,7 @@ Public Class ProjectInfoWindow
             If MySelectionDialog.FileName = "" Then
                 Return
             End If
-            If File.Exists(MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & MySelectionDialog.SafeFileName) Then
+            If IO.File.Exists(MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & MySelectionDialog.SafeFileName) Then
                 Dim dialog = New MessageWindow("ProjectImageAddErr1", "")
                 dialog.ShowDialog()
                 Return
@@ -193,7 +193,7 @@ Public Class ProjectInfoWindow
                 Dim NewPictureName As String = "Nok_" & MySelectionDialog.SafeFileName
                 ' File.Copy without overwrite throws if the target already exists; the catch below
                 ' reports it.
-                File.Copy(MySelectionDialog.FileName, MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & NewPictureName)
+                IO.File.Copy(MySelectionDialog.FileName, MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & NewPictureName)
                 ' The image grid is filled through Items, not ItemsSource; setting an ItemsSource
                 ' would make Insert, Add, Remove and Clear throw.
                 ProjectImagesDataGrid.Items.Insert(0, NewPictureName)
@@ -217,7 +217,7 @@ Public Class ProjectInfoWindow
         Try
             ' Only a double click opens the picture full screen in the Windows image viewer.
             If e.ClickCount = 2 Then
-                If File.Exists(MyFile) Then
+                If IO.File.Exists(MyFile) Then
                     Process.Start("C:\windows\system32\rundll32.exe", "C:\WINDOWS\System32\shimgvw.dll,ImageView_Fullscreen " & MyFile)
                 End If
             End If
@@ -236,7 +236,7 @@ Public Class ProjectInfoWindow
             If dialog.Result = "OK" Then
                 ' The file is deleted before the list entry is removed, so a failed delete keeps
                 ' the entry visible.
-                If File.Exists(MyFile) Then File.Delete(MyFile)
+                If IO.File.Exists(MyFile) Then IO.File.Delete(MyFile)
                 ProjectImagesDataGrid.Items.Remove(ProjectImagesDataGrid.SelectedItem)
                 ProjectImageImage.Source = Nothing
                 ' After a delete the first remaining image is selected and previewed; with none

@@ -246,7 +246,7 @@ Module UserRegisterModule
 
     End Sub
 
-    Private Function Encode(pass As String)
+    Friend Function Encode(pass As String)
         Dim encoded As String
         If pass <> "" Then
             Dim ToEncode As String = pass
@@ -256,7 +256,7 @@ Module UserRegisterModule
         End If
     End Function
 
-    Private Function Decode(pass As String)
+    Friend Function Decode(pass As String)
         Dim decoded As String
         If pass <> "" Then
             Dim Bytes_ As Byte() = Convert.FromBase64String(pass)
