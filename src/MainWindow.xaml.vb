@@ -22,12 +22,15 @@ Class MainWindow
 
     ' The cause or sub-cause just added; its name box takes the focus once it is shown.
     Private NewNode As Object
+    ' The name box where Enter was pressed last, while no other key has come since.
+    Private EnterBox As Object
     Private ReadOnly MainNodeNames() As String = {My.Settings.MainNode1, My.Settings.MainNode2, My.Settings.MainNode3,
                                                   My.Settings.MainNode4, My.Settings.MainNode5, My.Settings.MainNode6}
     Private ReadOnly IshikawaTrees As New List(Of TreeView)
 
     Public Sub New()
         InitializeComponent()
+        Resources("NodeFontSize") = My.Settings.MainNodeFontSize
         For i = 0 To 5
             GroupFamilies.Add(New ObjectModel.ObservableCollection(Of Family))
             AddMainNode(i)
@@ -58,7 +61,7 @@ Class MainWindow
         panel.Children.Add(header)
         panel.Children.Add(tree)
         Grid.SetRow(panel, If(index < 3, 0, 2))
-        Grid.SetColumn(panel, index Mod 3)
+        Grid.SetColumn(panel, index Mod 3 + 1)
         IshikawaGrid.Children.Add(panel)
     End Sub
 
@@ -86,6 +89,25 @@ Class MainWindow
             End If
             My.Settings.LicenseAgreement = True
             My.Settings.Save()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Asks before the program closes: to save the open project, or else to exit. The message's X
+    ''' keeps the program open. Declining the licence agreement closes it without asking.
+    ''' </summary>
+    Private Sub MainWindow_Closing(sender As Object, e As ComponentModel.CancelEventArgs) Handles Me.Closing
+        If Not My.Settings.LicenseAgreement Then Exit Sub
+        Dim msgwin As MessageWindow
+        If CurrentProjectFullPath <> "" Then
+            msgwin = New MessageWindow("SaveProject", "AppClose")
+            msgwin.ShowDialog()
+            If msgwin.Result = "OK" Then Save(CurrentProjectFullPath)
+            e.Cancel = msgwin.Result <> "OK" AndAlso msgwin.Result <> "NOK"
+        Else
+            msgwin = New MessageWindow("ExitApp", "")
+            msgwin.ShowDialog()
+            e.Cancel = msgwin.Result <> "OK"
         End If
     End Sub
 
@@ -262,6 +284,7 @@ Class MainWindow
 
     Private Sub ShowProject()
         StackPanel0.IsEnabled = True
+        FishHead.Content = CurrentProjectName
         RefreshTasks()
         CreateListof5Why()
     End Sub
@@ -314,13 +337,20 @@ Class MainWindow
     End Function
 
     Private Sub AddCauseButton_Click(sender As Object, e As RoutedEventArgs)
-        NewNode = New Family With {.CategoryName = MainNodeNames(sender.Tag), .NodeLevel = "0", .Tag = NextTag()}
-        GroupFamilies(sender.Tag).Add(NewNode)
-        RefreshTasks()
+        AddCause(sender.Tag)
     End Sub
 
     Private Sub AddSubCauseButton_Click(sender As Object, e As RoutedEventArgs)
-        Dim fam As Family = sender.DataContext
+        AddSubCause(sender.DataContext)
+    End Sub
+
+    Private Sub AddCause(index As Integer)
+        NewNode = New Family With {.CategoryName = MainNodeNames(index), .NodeLevel = "0", .Tag = NextTag()}
+        GroupFamilies(index).Add(NewNode)
+        RefreshTasks()
+    End Sub
+
+    Private Sub AddSubCause(fam As Family)
         NewNode = New FamilyMember With {.CategoryName = fam.CategoryName, .NodeLevel = "1", .Tag = NextTag()}
         fam.Members.Add(NewNode)
         RefreshTasks()
@@ -348,6 +378,47 @@ Class MainWindow
     End Sub
 
     ''' <summary>
+    ''' Enter pressed twice in a row in a name box adds another item at the same level, as its "+" does.
+    ''' </summary>
+    Private Sub NodeNameTextBox_PreviewKeyDown(sender As Object, e As KeyEventArgs)
+        If e.Key <> Key.Enter OrElse EnterBox IsNot sender Then
+            EnterBox = If(e.Key = Key.Enter, sender, Nothing)
+        Else
+            EnterBox = Nothing
+            Dim node As Object = sender.DataContext
+            If TypeOf node Is Family Then
+                AddCause(GroupFamilies.FindIndex(Function(group) group.Contains(node)))
+            Else
+                AddSubCause(ParentFamily(node))
+            End If
+        End If
+    End Sub
+
+    Private Function ParentFamily(member As FamilyMember) As Family
+        Return GroupFamilies.SelectMany(Function(group) group).First(Function(fam) fam.Members.Contains(member))
+    End Function
+
+    ''' <summary>
+    ''' A double-click on the fish head makes the tree font one point smaller, a click on the tail
+    ''' one point larger; the size is kept in MainNodeFontSize.
+    ''' </summary>
+    Private Sub FishHead_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles FishHead.MouseDoubleClick
+        ChangeFontSize(-1)
+    End Sub
+
+    Private Sub FishTail_Click(sender As Object, e As RoutedEventArgs) Handles FishTail.Click
+        ChangeFontSize(1)
+    End Sub
+
+    Private Sub ChangeFontSize(change As Double)
+        If My.Settings.MainNodeFontSize + change < 1 Then Exit Sub
+        My.Settings.MainNodeFontSize += change
+        My.Settings.Save()
+        Resources("NodeFontSize") = My.Settings.MainNodeFontSize
+        If CurrentProjectFullPath <> "" Then CreateListof5Why()
+    End Sub
+
+    ''' <summary>
     ''' Opens the cause editor for the row, with the arguments the 5Why Edit button passes.
     ''' </summary>
     Private Sub TasksDataGrid_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs) Handles TasksDataGrid.MouseDoubleClick
@@ -356,7 +427,7 @@ Class MainWindow
         Dim causeName As String = node.Name
         Dim subName As String = ""
         If TypeOf node Is FamilyMember Then
-            causeName = GroupFamilies.SelectMany(Function(group) group).First(Function(fam) fam.Members.Contains(node)).Name
+            causeName = ParentFamily(node).Name
             subName = node.Name
         End If
         Dim editor As New DataPanelWindow("TasksDataGrid", node.CategoryName, node.Tag, causeName, subName, node.Weight, node.Action,

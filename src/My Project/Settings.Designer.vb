@@ -117,13 +117,16 @@ Namespace My
             End Get
         End Property
 
-        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("12")>  _
-        Public ReadOnly Property MainNodeFontSize() As Double
+        Public Property MainNodeFontSize() As Double
             Get
                 Return CType(Me("MainNodeFontSize"),Double)
             End Get
+            Set
+                Me("MainNodeFontSize") = value
+            End Set
         End Property
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
