@@ -692,18 +692,18 @@ Public Class DataPanelWindow
             MyOpenFileDialog.ShowDialog()
             ' Cancelling the file dialog leaves FileName empty.
             If MyOpenFileDialog.FileName = "" Then Exit Sub
-            If IO.File.Exists(ProjectDir & "\" & MyOpenFileDialog.SafeFileName) Then
-                Dim MyDialog As New MessageWindow("ProjectImageAddErr1", "")
-                MyDialog.ShowDialog()
-                Exit Sub
-            End If
 
             Dim FilePath = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName
             Dim CauseImg As IEnumerable(Of String) = Directory.EnumerateFiles(FilePath, "*.*", SearchOption.AllDirectories)
             ' The stored name is prefixed with the count of all files under the project picture
             ' folder, including subfolders. For example, 3 files and pump.jpg give "_mech_3
-            ' pump.jpg". The existence check above tests only the unprefixed name.
+            ' pump.jpg".
             Dim ItemNo As String = "_mech_" & CauseImg.Count & " " & MyOpenFileDialog.SafeFileName
+            If IO.File.Exists(ProjectDir & "\" & ItemNo) Then
+                Dim MyDialog As New MessageWindow("ProjectImageAddErr1", "")
+                MyDialog.ShowDialog()
+                Exit Sub
+            End If
 
             IO.File.Copy(MyOpenFileDialog.FileName, ProjectDir & "\" & ItemNo)
 

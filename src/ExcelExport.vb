@@ -332,7 +332,7 @@ Module ExcelExport
                 End If
             Next
         Else
-            Application.Current.Dispatcher.Invoke(New SetCheckBoxCallback(AddressOf SetCheckBox), 10)
+            Application.Current.Dispatcher.Invoke(New SetCheckBoxCallback(AddressOf SetCheckBox), value)
         End If
     End Sub
 
@@ -367,6 +367,7 @@ Module ExcelExport
     End Sub
 
     Public Sub ExportXls(ByVal dg As DataGrid)
+        Dim appXL As Microsoft.Office.Interop.Excel.Application = Nothing
         Try
             ' Dispatcher.Invoke waits for the step to run on the UI thread. The bar moves once at
             ' the start, once per upper and lower column, and once per group in the table.
@@ -379,7 +380,7 @@ Module ExcelExport
             rowWhy = 2
             colWhy = 20
             IndexCol = 1
-            Dim appXL As New Microsoft.Office.Interop.Excel.Application
+            appXL = New Microsoft.Office.Interop.Excel.Application
             appXL.DisplayAlerts = False
             Dim wbXl As Microsoft.Office.Interop.Excel.Workbook = appXL.Workbooks.Add
             ' Workbooks.Add creates as many sheets as Excel's new-workbook setting gives. This
@@ -585,10 +586,10 @@ Module ExcelExport
                 Application.Current.Dispatcher.Invoke(DirectCast(AddressOf UpdateProgressBar, ProgressBarDelegate), System.Windows.Threading.DispatcherPriority.Background)
                 For Each item As Family In gr
                     exrange = xlWorkSheetTabela.Range("B" & maxy & ":K" & maxy)
-                    exrange.Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle = xlContinuous
+                    exrange.Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle = Excel.XlLineStyle.xlContinuous
                     exrange.Borders(Excel.XlBordersIndex.xlEdgeBottom).Color = RGB(0, 0, 0)
 
-                    exrange.Borders(Excel.XlBordersIndex.xlEdgeTop).LineStyle = xlContinuous
+                    exrange.Borders(Excel.XlBordersIndex.xlEdgeTop).LineStyle = Excel.XlLineStyle.xlContinuous
                     exrange.Borders(Excel.XlBordersIndex.xlEdgeTop).Color = RGB(0, 0, 0)
 
                     exrange.Borders(Excel.XlBordersIndex.xlEdgeLeft).LineStyle = Excel.XlLineStyle.xlLineStyleNone
@@ -634,10 +635,10 @@ Module ExcelExport
                     maxy = maxy + 1
                     For Each itm As FamilyMember In item.Members
                         exrange = xlWorkSheetTabela.Range("B" & maxy & ":K" & maxy)
-                        exrange.Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle = xlContinuous
+                        exrange.Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle = Excel.XlLineStyle.xlContinuous
                         exrange.Borders(Excel.XlBordersIndex.xlEdgeBottom).Color = RGB(0, 0, 0)
 
-                        exrange.Borders(Excel.XlBordersIndex.xlEdgeTop).LineStyle = xlContinuous
+                        exrange.Borders(Excel.XlBordersIndex.xlEdgeTop).LineStyle = Excel.XlLineStyle.xlContinuous
                         exrange.Borders(Excel.XlBordersIndex.xlEdgeTop).Color = RGB(0, 0, 0)
 
                         exrange.Borders(Excel.XlBordersIndex.xlEdgeLeft).LineStyle = Excel.XlLineStyle.xlLineStyleNone
@@ -695,14 +696,15 @@ Module ExcelExport
 
             ' Dark fill beside the table, so the sheet frames the task columns.
             xlWorkSheetTabela.Range("L1:P" & (maxy - 1)).Interior.Color = RGB(64, 64, 64)
-            ' Excel stays hidden while it is drawing and is shown only at the end. The workbook is
+            ' Excel stays hidden while it is drawing and is shown at the end. The workbook is
             ' left open and unsaved for the user.
             appXL.Visible = True
             appXL.WindowState = Excel.XlWindowState.xlMaximized
             StopProgressBar()
         Catch ex As Exception
             ' Any exception stops the export at the failing step. Only its message is shown, and
-            ' sheets drawn so far stay in the Excel instance.
+            ' Excel, once created, is shown with the sheets drawn so far.
+            If appXL IsNot Nothing Then appXL.Visible = True
             Dim mesg As New MessageWindow("GeneralErr", ex.Message)
             mesg.ShowDialog()
             StopProgressBar()

@@ -209,9 +209,9 @@ Public Class LoadWindow
             If SelectedItem.GetType.ToString.Contains("File") Then ' SELECTED IS FILE
                 Dim attr As FileAttributes = System.IO.File.GetAttributes(SelectedItem.path)
 
-                ' Locks only a file whose attributes are exactly Normal; a file that also carries
-                ' Archive or another flag is left unchanged.
-                If attr.ToString = "Normal" Then
+                ' Locks any file that is not read-only yet. ReadOnly replaces its other flags, such
+                ' as Archive, so Unblock finds exactly ReadOnly.
+                If Not attr.HasFlag(FileAttributes.ReadOnly) Then
                     System.IO.File.SetAttributes(SelectedItem.path, FileAttributes.ReadOnly)
                     LoadDirAndProjects()
                 End If

@@ -62,7 +62,8 @@ Partial Public Class NewProjectWindow
             TreeViewLoadProjects.Items.Refresh()
 
         Catch ex As Exception
-
+            Dim mm As New MessageWindow("GeneralErr", ex.Message)
+            mm.ShowDialog()
         End Try
     End Sub
 
@@ -322,8 +323,8 @@ Partial Public Class NewProjectWindow
             If item.GetType.ToString.Contains("File") Then
                 Dim s As FileAttributes = IO.File.GetAttributes(item.path)
 
-                ' Matches only a file with no attributes set at all.
-                If s.ToString = "Normal" Then
+                ' Locks any file that is not read-only yet, with ReadOnly as its only flag.
+                If Not s.HasFlag(FileAttributes.ReadOnly) Then
                     IO.File.SetAttributes(item.path, FileAttributes.ReadOnly)
                     LoadDirAndProjects()
                 End If

@@ -40,6 +40,7 @@ Module ProcesuresModule
         Try
             Dim myWindow As MainWindow = CType(Application.Current.Windows(0), MainWindow)
             myWindow.FiveWhyGrid.Children.Clear()
+            myWindow.FiveWhyGrid.RowDefinitions.RemoveRange(3, myWindow.FiveWhyGrid.RowDefinitions.Count - 3)
 
             Dim border1 As New Border
             border1.Background = New SolidColorBrush(Colors.AliceBlue)
@@ -163,7 +164,7 @@ Module ProcesuresModule
     Public Async Sub LogServerOpenFile(projectName As String)
         Try
             ' Fields are joined in the order date, user, project, domain, each followed by "*".
-            Dim myStr2 As String = "http://usagelog.example/belvalix/Reg/90438049384343904390.php?djslkdjsdjsldksjldkjsdsdhsoiduysoid=" & Format(Date.Today, "yyyy-MM-dd") & "*" & Environment.UserName & "*" & projectName & "*" & Environment.UserDomainName & "*"
+            Dim myStr2 As String = "http://usagelog.example/belvalix/Reg/90438049384343904390.php?djslkdjsdjsldksjldkjsdsdhsoiduysoid=" & Format(Date.Today, "yyyy-MM-dd") & "*" & Environment.UserName & "*" & Uri.EscapeDataString(projectName) & "*" & Environment.UserDomainName & "*"
             Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(myStr2)
             Dim response2 As WebResponse = Await request.GetResponseAsync()
             response2.Close()

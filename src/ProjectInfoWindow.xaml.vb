@@ -184,7 +184,7 @@ Public Class ProjectInfoWindow
             If MySelectionDialog.FileName = "" Then
                 Return
             End If
-            If IO.File.Exists(MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & MySelectionDialog.SafeFileName) Then
+            If IO.File.Exists(MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\Nok_" & MySelectionDialog.SafeFileName) Then
                 Dim dialog = New MessageWindow("ProjectImageAddErr1", "")
                 dialog.ShowDialog()
                 Return
