@@ -5,7 +5,6 @@ Imports Excel = Microsoft.Office.Interop.Excel
 
 Module ExcelExport
 
-    Public Property xlContinuous
     Private rowWhy As Integer
 
     Private colWhy As Integer
@@ -239,14 +238,14 @@ Module ExcelExport
     End Sub
 
     Public Sub ArrowTreeDown(ByVal xlWorkSheet As Microsoft.Office.Interop.Excel.Worksheet, ByVal c As Integer, ByVal r As Integer, ByVal h As Integer, ByVal indx As Single)
-        Dim ArrowBoxDoleewa As Microsoft.Office.Interop.Excel.Shape
+        Dim ArrowBoxDown As Microsoft.Office.Interop.Excel.Shape
 
-        ArrowBoxDoleewa = xlWorkSheet.Shapes.AddLine(c, r, c, h)
-        ArrowBoxDoleewa.Name = "ArrowDown"
-        ArrowBoxDoleewa.Line.EndArrowheadStyle = Microsoft.Office.Core.MsoArrowheadStyle.msoArrowheadStealth
-        ArrowBoxDoleewa.Line.ForeColor.RGB = RGB(0, 176, 240)
-        ArrowBoxDoleewa.Line.Weight = 1.0!
-        ArrowBoxDoleewa.Line.Style = Microsoft.Office.Core.MsoLineStyle.msoLineThickThin
+        ArrowBoxDown = xlWorkSheet.Shapes.AddLine(c, r, c, h)
+        ArrowBoxDown.Name = "ArrowDown"
+        ArrowBoxDown.Line.EndArrowheadStyle = Microsoft.Office.Core.MsoArrowheadStyle.msoArrowheadStealth
+        ArrowBoxDown.Line.ForeColor.RGB = RGB(0, 176, 240)
+        ArrowBoxDown.Line.Weight = 1.0!
+        ArrowBoxDown.Line.Style = Microsoft.Office.Core.MsoLineStyle.msoLineThickThin
 
     End Sub
 
@@ -278,7 +277,7 @@ Module ExcelExport
             .Gradient.ColorStops.Add(1).Color = RGB(colorR, ColorG, colorB)
         End With
         exrange.HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
-        exrange.VerticalAlignment = Excel.XlHAlign.xlHAlignCenter
+        exrange.VerticalAlignment = Excel.XlVAlign.xlVAlignCenter
         exrange.Borders.LineStyle = Excel.XlLineStyle.xlContinuous
         exrange.BorderAround(Excel.XlLineStyle.xlDouble, Excel.XlBorderWeight.xlHairline, Excel.XlColorIndex.xlColorIndexAutomatic)
     End Sub
@@ -297,7 +296,7 @@ Module ExcelExport
             .Gradient.ColorStops.Add(1).Color = RGB(colorR, ColorG, colorB)
         End With
         exrange.HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
-        exrange.VerticalAlignment = Excel.XlHAlign.xlHAlignCenter
+        exrange.VerticalAlignment = Excel.XlVAlign.xlVAlignCenter
         exrange.Borders.LineStyle = Excel.XlLineStyle.xlContinuous
         exrange.BorderAround(Excel.XlLineStyle.xlDouble, Excel.XlBorderWeight.xlHairline, Excel.XlColorIndex.xlColorIndexAutomatic)
     End Sub
@@ -316,7 +315,7 @@ Module ExcelExport
             .Gradient.ColorStops.Add(1).Color = RGB(colorR, ColorG, colorB)
         End With
         exrange.HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
-        exrange.VerticalAlignment = Excel.XlHAlign.xlHAlignCenter
+        exrange.VerticalAlignment = Excel.XlVAlign.xlVAlignCenter
         exrange.Borders.LineStyle = Excel.XlLineStyle.xlContinuous
         exrange.BorderAround(Excel.XlLineStyle.xlDouble, Excel.XlBorderWeight.xlHairline, Excel.XlColorIndex.xlColorIndexAutomatic)
     End Sub
@@ -618,12 +617,12 @@ Module ExcelExport
                         ' A year of 0001 is the default DateTime value and is taken as "no date",
                         ' so the cell is left blank. Other dates are written as text in the
                         ' DateFormat setting.
-                        If Format(item.StartDate, "yyyy").ToString() <> "0001" Then xlWorkSheetTabela.Cells(maxy, 7) = Format(item.StartDate, My.Settings.DateFormat).ToString()
+                        If Format(item.StartDate, "yyyy") <> "0001" Then xlWorkSheetTabela.Cells(maxy, 7) = Format(item.StartDate, My.Settings.DateFormat)
 
                         xlWorkSheetTabela.Cells(maxy, 8) = item.Priority
                         xlWorkSheetTabela.Cells(maxy, 9) = item.CorrectiveAction
 
-                        If Format(item.CloseDate, "yyyy").ToString() <> "0001" Then xlWorkSheetTabela.Cells(maxy, 10) = Format(item.CloseDate, My.Settings.DateFormat).ToString()
+                        If Format(item.CloseDate, "yyyy") <> "0001" Then xlWorkSheetTabela.Cells(maxy, 10) = Format(item.CloseDate, My.Settings.DateFormat)
 
                         xlWorkSheetTabela.Cells(maxy, 11) = item.Status
                         NormalBox2(xlWorkSheetTabela, CType(xlWorkSheetTabela.Cells(maxy, 11).left + 5, Integer), CType(xlWorkSheetTabela.Cells(maxy, 11).top + 5, Integer), CType(xlWorkSheetTabela.Cells(maxy, 11).width - 10, Integer), xlWorkSheetTabela.Cells(maxy, 11).height - 10, item.Status, 0, "", 155, item.Status)
@@ -653,12 +652,12 @@ Module ExcelExport
                         xlWorkSheetTabela.Cells(maxy, 5) = itm.Action
                         xlWorkSheetTabela.Cells(maxy, 6) = itm.Owner
                         NormalBox2(xlWorkSheetTabela, CType(xlWorkSheetTabela.Cells(maxy, 6).left + 5, Integer), CType(xlWorkSheetTabela.Cells(maxy, 6).top + 5, Integer), CType(xlWorkSheetTabela.Cells(maxy, 6).width - 10, Integer), xlWorkSheetTabela.Cells(maxy, 6).height - 10, itm.Owner, 0, "", 155, "")
-                        If Format(itm.StartDate, "yyyy").ToString() <> "0001" Then xlWorkSheetTabela.Cells(maxy, 7) = Format(itm.StartDate, My.Settings.DateFormat).ToString()
+                        If Format(itm.StartDate, "yyyy") <> "0001" Then xlWorkSheetTabela.Cells(maxy, 7) = Format(itm.StartDate, My.Settings.DateFormat)
                         xlWorkSheetTabela.Cells(maxy, 8) = itm.Priority
 
                         xlWorkSheetTabela.Cells(maxy, 9) = itm.CorrectiveAction
 
-                        If Format(itm.CloseDate, "yyyy").ToString() <> "0001" Then xlWorkSheetTabela.Cells(maxy, 10) = Format(itm.CloseDate, My.Settings.DateFormat).ToString()
+                        If Format(itm.CloseDate, "yyyy") <> "0001" Then xlWorkSheetTabela.Cells(maxy, 10) = Format(itm.CloseDate, My.Settings.DateFormat)
                         xlWorkSheetTabela.Cells(maxy, 11) = itm.Status
                         NormalBox2(xlWorkSheetTabela, CType(xlWorkSheetTabela.Cells(maxy, 11).left + 5, Integer), CType(xlWorkSheetTabela.Cells(maxy, 11).top + 5, Integer), CType(xlWorkSheetTabela.Cells(maxy, 11).width - 10, Integer), xlWorkSheetTabela.Cells(maxy, 11).height - 10, itm.Status, 0, "", 155, itm.Status)
                         Why(wsWhy, itm.WhyList, itm.Name, itm.Mark)
@@ -678,7 +677,7 @@ Module ExcelExport
             exrange.Font.Name = "./#Segoe UI"
             exrange.Font.Size = 9
             exrange.WrapText = True
-            exrange.VerticalAlignment = Excel.XlHAlign.xlHAlignCenter
+            exrange.VerticalAlignment = Excel.XlVAlign.xlVAlignCenter
             exrange = xlWorkSheetTabela.Range("G2:G" & (maxy - 1))
             exrange.Font.Color = RGB(0, 112, 192)
 
