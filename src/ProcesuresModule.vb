@@ -44,9 +44,9 @@ Module ProcesuresModule
 
             Dim border1 As New Border
             border1.Background = New SolidColorBrush(Colors.AliceBlue)
-            border1.SetValue(Grid.ColumnProperty, CInt(0))
-            border1.SetValue(Grid.RowProperty, CInt(0))
-            border1.SetValue(Grid.ColumnSpanProperty, CInt(7))
+            border1.SetValue(Grid.ColumnProperty, 0)
+            border1.SetValue(Grid.RowProperty, 0)
+            border1.SetValue(Grid.ColumnSpanProperty, 7)
             myWindow.FiveWhyGrid.Children.Add(border1)
             Dim btn As New Controls.Button
             Dim btnImage As New Uri("pack://application:,,,/Images/save.jpg")
@@ -58,8 +58,8 @@ Module ProcesuresModule
             btn.Content = myImage
             btn.Style = CType(myWindow.FindResource("StyleButtonSubMenu"), Style)
             btn.HorizontalAlignment = HorizontalAlignment.Left
-            btn.SetValue(Grid.ColumnProperty, CInt(1))    ' Set column to 1
-            btn.SetValue(Grid.RowProperty, CInt(0))      ' Set row to 0
+            btn.SetValue(Grid.ColumnProperty, 1)    ' Set column to 1
+            btn.SetValue(Grid.RowProperty, 0)      ' Set row to 0
             btn.ToolTip = "Save Project"
             ' The enabled state is copied once, when the button is built; later changes to
             ' StackPanel0 do not reach it.
@@ -71,60 +71,60 @@ Module ProcesuresModule
 
 
             Dim gridSplitter1 As New GridSplitter
-            gridSplitter1.SetValue(Grid.ColumnProperty, CInt(2))
-            gridSplitter1.SetValue(Grid.RowProperty, CInt(0))
-            gridSplitter1.SetValue(Grid.RowSpanProperty, CInt(3))
+            gridSplitter1.SetValue(Grid.ColumnProperty, 2)
+            gridSplitter1.SetValue(Grid.RowProperty, 0)
+            gridSplitter1.SetValue(Grid.RowSpanProperty, 3)
             gridSplitter1.Width = 5
             gridSplitter1.ResizeDirection = GridResizeDirection.Columns
             gridSplitter1.HorizontalAlignment = HorizontalAlignment.Left
             myWindow.FiveWhyGrid.Children.Add(gridSplitter1)
             Dim gridSplitter3 As New GridSplitter
-            gridSplitter3.SetValue(Grid.ColumnProperty, CInt(3))
-            gridSplitter3.SetValue(Grid.RowProperty, CInt(0))
-            gridSplitter3.SetValue(Grid.RowSpanProperty, CInt(3))
+            gridSplitter3.SetValue(Grid.ColumnProperty, 3)
+            gridSplitter3.SetValue(Grid.RowProperty, 0)
+            gridSplitter3.SetValue(Grid.RowSpanProperty, 3)
             gridSplitter3.Width = 5
             gridSplitter3.ResizeDirection = GridResizeDirection.Columns
             gridSplitter3.HorizontalAlignment = HorizontalAlignment.Left
             myWindow.FiveWhyGrid.Children.Add(gridSplitter3)
 
-            ' ww2 is the column (1 to 3) and ww1 is the row, starting at row 1. Example: the sixth
-            ' tree goes to column 3, row 2; then ww1 becomes 3 and a 450 pixel row is added, even
+            ' treeColumn (1 to 3) and treeRow (from 1) place each tree. Example: the sixth
+            ' tree goes to column 3, row 2; then treeRow becomes 3 and a 450 pixel row is added, even
             ' if no tree follows.
-            Dim ww1 As Integer = 1
-            Dim ww2 As Integer = 1
-            For Each whylist In MainWindow.GroupFamilies
-                For Each whylistt As Family In whylist
+            Dim treeRow As Integer = 1
+            Dim treeColumn As Integer = 1
+            For Each group In MainWindow.GroupFamilies
+                For Each fam As Family In group
 
                     ' An empty first why takes no cell. An empty WhyList throws here and ends the
                     ' loop, and trees already placed stay.
-                    If whylistt.WhyList(0) <> "" Then
+                    If fam.WhyList(0) <> "" Then
                         ' The instance is not kept; only its constructor runs.
-                        Dim why5 As New Build5whyTreeClass(whylistt.Name, "", whylistt.Mark, whylistt.WhyList, ww2, ww1, whylistt.Tag)
-                        ww2 = ww2 + 1
-                        If ww2 = 4 Then
-                            ww2 = 1
-                            ww1 = ww1 + 1
-                            If ww1 > 2 Then
-                                Dim newRow4 As New RowDefinition
-                                newRow4.Height = New GridLength(450)
-                                myWindow.FiveWhyGrid.RowDefinitions.Add(newRow4)
+                        Dim why5 As New Build5whyTreeClass(fam.Name, "", fam.Mark, fam.WhyList, treeColumn, treeRow, fam.Tag)
+                        treeColumn = treeColumn + 1
+                        If treeColumn = 4 Then
+                            treeColumn = 1
+                            treeRow = treeRow + 1
+                            If treeRow > 2 Then
+                                Dim newRow As New RowDefinition
+                                newRow.Height = New GridLength(450)
+                                myWindow.FiveWhyGrid.RowDefinitions.Add(newRow)
                             End If
                         End If
                     End If
                     ' Members come after their family, so they fill the cells that follow it.
-                    For Each whylistm As FamilyMember In whylistt.Members
-                        If whylistm.WhyList(0) <> "" Then
+                    For Each member As FamilyMember In fam.Members
+                        If member.WhyList(0) <> "" Then
                             ' Member trees pass the family name, while family trees pass an empty
                             ' string.
-                            Dim why5 As New Build5whyTreeClass(whylistm.Name, whylistt.Name, whylistm.Mark, whylistm.WhyList, ww2, ww1, whylistm.Tag)
-                            ww2 = ww2 + 1
-                            If ww2 = 4 Then
-                                ww2 = 1
-                                ww1 = ww1 + 1
-                                If ww1 > 2 Then
-                                    Dim newRow4 As New RowDefinition
-                                    newRow4.Height = New GridLength(450)
-                                    myWindow.FiveWhyGrid.RowDefinitions.Add(newRow4)
+                            Dim why5 As New Build5whyTreeClass(member.Name, fam.Name, member.Mark, member.WhyList, treeColumn, treeRow, member.Tag)
+                            treeColumn = treeColumn + 1
+                            If treeColumn = 4 Then
+                                treeColumn = 1
+                                treeRow = treeRow + 1
+                                If treeRow > 2 Then
+                                    Dim newRow As New RowDefinition
+                                    newRow.Height = New GridLength(450)
+                                    myWindow.FiveWhyGrid.RowDefinitions.Add(newRow)
                                 End If
                             End If
                         End If
@@ -164,10 +164,10 @@ Module ProcesuresModule
     Public Async Sub LogServerOpenFile(projectName As String)
         Try
             ' Fields are joined in the order date, user, project, domain, each followed by "*".
-            Dim myStr2 As String = "http://usagelog.example/belvalix/Reg/90438049384343904390.php?djslkdjsdjsldksjldkjsdsdhsoiduysoid=" & Format(Date.Today, "yyyy-MM-dd") & "*" & Environment.UserName & "*" & Uri.EscapeDataString(projectName) & "*" & Environment.UserDomainName & "*"
-            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(myStr2)
-            Dim response2 As WebResponse = Await request.GetResponseAsync()
-            response2.Close()
+            Dim logUrl As String = "http://usagelog.example/belvalix/Reg/90438049384343904390.php?djslkdjsdjsldksjldkjsdsdhsoiduysoid=" & Format(Date.Today, "yyyy-MM-dd") & "*" & Environment.UserName & "*" & Uri.EscapeDataString(projectName) & "*" & Environment.UserDomainName & "*"
+            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(logUrl)
+            Dim response As WebResponse = Await request.GetResponseAsync()
+            response.Close()
         Catch
         End Try
 
