@@ -47,29 +47,27 @@ Public Class Build5whyTreeClass
             HeaderNodes2.Margin = New Thickness(15, 0, 0, 0)
             HeaderNodes2.HorizontalAlignment = System.Windows.HorizontalAlignment.Left
 
-            Dim la As New Label
-            la.Content = RootCauseType
-            la.Style = W1.FindResource("StyleLabel2")
+            Dim CauseTypeLabel As New Label
+            CauseTypeLabel.Content = RootCauseType
+            CauseTypeLabel.Style = W1.FindResource("StyleLabel2")
             ' A type other than these three keeps whatever background StyleLabel2 gives.
             Select Case RootCauseType
                 Case "Root Cause"
-                    la.Background = New SolidColorBrush(Colors.Red)
+                    CauseTypeLabel.Background = New SolidColorBrush(Colors.Red)
                 Case "Escape Point"
-                    la.Background = New SolidColorBrush(Colors.DarkOrange)
+                    CauseTypeLabel.Background = New SolidColorBrush(Colors.DarkOrange)
                 Case "Systemic Issue"
-                    la.Background = New SolidColorBrush(Colors.Blue)
+                    CauseTypeLabel.Background = New SolidColorBrush(Colors.Blue)
             End Select
 
-            Dim la1 As New Label
-            la1.Content = RootCauseName
-            la1.FontWeight = FontWeights.Bold
-            la1.Content = MainRootCauseName
-            la1.Style = W1.FindResource("StyleLabel1")
+            Dim MainCauseLabel As New Label
+            MainCauseLabel.FontWeight = FontWeights.Bold
+            MainCauseLabel.Content = MainRootCauseName
+            MainCauseLabel.Style = W1.FindResource("StyleLabel1")
 
-            Dim la2 As New Label
-            la2.Content = RootCauseName
-            la2.Content = RootCauseName
-            la2.Style = W1.FindResource("StyleLabel1")
+            Dim CauseLabel As New Label
+            CauseLabel.Content = RootCauseName
+            CauseLabel.Style = W1.FindResource("StyleLabel1")
             Dim ButtonEdit As New Button
             Dim bitmap = New BitmapImage(New Uri("pack://application:,,,/Images/edit.jpg"))
             Dim img = New Image()
@@ -223,9 +221,9 @@ Public Class Build5whyTreeClass
             ' Stacking order is type label, main cause name, cause name, buttons, then the tree.
             HeaderNodes2.Children.Add(ButtonEdit)
             HeaderNodes2.Children.Add(ButtonCopy)
-            HeaderNodes1.Children.Add(la)
-            HeaderNodes1.Children.Add(la1)
-            HeaderNodes1.Children.Add(la2)
+            HeaderNodes1.Children.Add(CauseTypeLabel)
+            HeaderNodes1.Children.Add(MainCauseLabel)
+            HeaderNodes1.Children.Add(CauseLabel)
             HeaderNodes1.Children.Add(HeaderNodes2)
             HeaderNodes1.Children.Add(FivewhyTree)
 
