@@ -10,13 +10,13 @@ Imports System.Windows.Media.Imaging
 Public Class ImageConverter : Implements IValueConverter
 
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-        Dim Controler = TryCast(value, String)
+        Dim NodeLevel = TryCast(value, String)
         Dim imgSource As Image = New Image
-        If Controler IsNot Nothing AndAlso Controler = "0" Then
+        If NodeLevel IsNot Nothing AndAlso NodeLevel = "0" Then
             Dim img1 As New BitmapImage(New Uri("pack://application:,,,/Images/N0.ico"))
             imgSource.Source = img1
             Return (imgSource.Source) 'Return front control icon (N0)
-        ElseIf Controler IsNot Nothing AndAlso Controler = "1" Then
+        ElseIf NodeLevel IsNot Nothing AndAlso NodeLevel = "1" Then
             Dim img2 As New BitmapImage(New Uri("pack://application:,,,/Images/N1.ico"))
             imgSource.Source = img2
             Return (imgSource.Source) 'Return front control icon (N1)
