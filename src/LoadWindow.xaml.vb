@@ -21,13 +21,11 @@ Public Class LoadWindow
         End Try
     End Sub
     Public Sub LoadDirAndProjects()
-        Dim MainWin As MainWindow = Application.Current.Windows(0)
         ' The shared list is cleared before rebuilding, so each reload replaces the tree instead
         ' of appending duplicates.
         MainWindow.Directories.Clear()
         TreeViewLoadProjects.ItemsSource = MainWindow.Directories
         Dim i As Integer
-        Dim j As Integer
         For Each dir As String In Directory.EnumerateDirectories(MainWindow.AppPath & "\Projects")
             ' Keeps the text after the last backslash, e.g. "...\Projects\Pumps" gives "Pumps".
             Dim TempFolder As New Folder With {.Name = dir.Substring(dir.LastIndexOf("\") + 1 _
@@ -36,7 +34,6 @@ Public Class LoadWindow
             MainWindow.Directories.Add(TempFolder)
 
             For Each filePath As String In Directory.EnumerateFiles(dir, "*.ish")
-                j += 1
                 Dim attr As FileAttributes = System.IO.File.GetAttributes(filePath)
                 ' Index i must match the folder just added, so it is raised only after that
                 ' folder's files are listed.
@@ -53,8 +50,7 @@ Public Class LoadWindow
         TreeViewLoadProjects.Items.Refresh()
     End Sub
     Private Sub MessageButtonL_Click(sender As Object, e As RoutedEventArgs) Handles MessageButtonL.Click
-        Dim SelectedItem As New Object
-        SelectedItem = TreeViewLoadProjects.SelectedItem
+        Dim SelectedItem As Object = TreeViewLoadProjects.SelectedItem
         If SelectedItem IsNot Nothing Then
             ' Matches on the type name, so only items of a type whose name contains "File" can be
             ' opened. Folder nodes get the error message.
@@ -107,7 +103,6 @@ Public Class LoadWindow
     End Function
     Private Sub AddFolderButton_Click(sender As Object, e As RoutedEventArgs) Handles AddFolderButton.Click
         Try
-            Dim NewDirName As String = MainWindow.AppPath & "\Projects"
             If Not IsValidFileNameOrPath(AddFolderTextBox.Text) Then
                 ' A rejected name is cleared without any message.
                 AddFolderTextBox.Text = ""

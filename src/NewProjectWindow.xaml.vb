@@ -46,14 +46,14 @@ Partial Public Class NewProjectWindow
 
                 MainWindow.Directories.Add(newdir)
 
-                For Each files In Directory.EnumerateFiles(dir, "*.ish")
-                    fileName = files.Substring(files.LastIndexOf("\") + 1, files.Length - files.LastIndexOf("\") - 1)
+                For Each filePath In Directory.EnumerateFiles(dir, "*.ish")
+                    fileName = filePath.Substring(filePath.LastIndexOf("\") + 1, filePath.Length - filePath.LastIndexOf("\") - 1)
 
-                    Dim attr = IO.File.GetAttributes(files)
+                    Dim attr = IO.File.GetAttributes(filePath)
 
                     ' j is the index of the folder just added, so this only lines up because the
                     ' list was cleared first and each folder is appended before its files.
-                    MainWindow.Directories(j).Files.Add(New File With {.Name = fileName, .Path = files, .Attribute = attr.ToString})
+                    MainWindow.Directories(j).Files.Add(New File With {.Name = fileName, .Path = filePath, .Attribute = attr.ToString})
                 Next
 
                 j = j + 1
@@ -69,27 +69,23 @@ Partial Public Class NewProjectWindow
 
     Public Function CheckProjectName(findProjectName As String) As Boolean
         Try
-            Dim result, dirr As Boolean
-
-            dirr = False
+            Dim found As Boolean
 
             For Each dir As String In Directory.EnumerateDirectories(MainWindow.AppPath & "\Projects")
-                For Each files In Directory.EnumerateFiles(dir, "*.ish")
-                    Dim fileName = files.Substring(files.LastIndexOf("\") + 1, files.Length - files.LastIndexOf("\") - 1)
+                For Each filePath In Directory.EnumerateFiles(dir, "*.ish")
+                    Dim fileName = filePath.Substring(filePath.LastIndexOf("\") + 1, filePath.Length - filePath.LastIndexOf("\") - 1)
                     ' Case-insensitive and across every folder, so "plan" is taken if "PLAN.ish"
                     ' exists in any folder, not just the selected one.
                     If UCase(fileName) = UCase(findProjectName & ".ish") Then
-                        dirr = True
+                        found = True
                     End If
                 Next
             Next
 
-            If dirr = True Then result = True
-
 
             ' If enumeration throws, the Catch returns the Boolean default False, so the name is
             ' then treated as free.
-            Return result
+            Return found
 
         Catch ex As Exception
 
@@ -122,8 +118,6 @@ Partial Public Class NewProjectWindow
                 Dim mm As New MessageWindow("ErrOpenNewProject2", "")
                 mm.ShowDialog()
             Else
-
-                Dim item = TreeViewLoadProjects.SelectedItem
 
                 If CheckProjectName(NewProjectName.Text) Then
                     Dim mm As New MessageWindow("ErrOpenNewProject1", "")
@@ -162,10 +156,6 @@ Partial Public Class NewProjectWindow
             ' The window has no system title bar, so the header drags it.
             DragMove()
         End If
-    End Sub
-
-    Private Sub TreeViewLoadProjects_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles TreeViewLoadProjects.MouseDown
-
     End Sub
 
     Private Sub TreeViewLoadProjects_SelectedItemChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Object)) Handles TreeViewLoadProjects.SelectedItemChanged
@@ -244,19 +234,19 @@ Partial Public Class NewProjectWindow
             Dim item = TreeViewLoadProjects.SelectedItem
 
             If item.GetType.ToString.Contains("File") Then
-                Dim s As FileAttributes = IO.File.GetAttributes(item.path)
+                Dim attr As FileAttributes = IO.File.GetAttributes(item.path)
 
                 ' The string is exactly "ReadOnly" only when it is the sole flag; "ReadOnly,
                 ' Archive" does not match here.
-                If s.ToString = "ReadOnly" Then
+                If attr.ToString = "ReadOnly" Then
                     Dim mm As New MessageWindow("DeleteProjectNOK_ReadOnly", "")
                     mm.ShowDialog()
                 Else
                     ' Length minus 5 drops the backslash and the four characters of ".ish", e.g.
                     ' "...\Work\Plan.ish" gives "Plan".
-                    Dim k = item.path.Substring(item.path.LastIndexOf("\") + 1, (item.path.Length - item.path.LastIndexOf("\") - 5))
+                    Dim ProjName = item.path.Substring(item.path.LastIndexOf("\") + 1, (item.path.Length - item.path.LastIndexOf("\") - 5))
 
-                    Dim mm As New MessageWindow("DeleteProject", k)
+                    Dim mm As New MessageWindow("DeleteProject", ProjName)
                     mm.ShowDialog()
 
                     If mm.Result = "OK" Then
@@ -267,8 +257,8 @@ Partial Public Class NewProjectWindow
 
                         ' The pictures folder named after the project goes too, recursively, and
                         ' only after the confirmed file delete.
-                        If Directory.Exists(MainWindow.AppPath & "\System\Pictures\" & k) Then
-                            Directory.Delete(MainWindow.AppPath & "\System\Pictures\" & k, True)
+                        If Directory.Exists(MainWindow.AppPath & "\System\Pictures\" & ProjName) Then
+                            Directory.Delete(MainWindow.AppPath & "\System\Pictures\" & ProjName, True)
                         End If
 
                     End If
@@ -290,9 +280,9 @@ Partial Public Class NewProjectWindow
             Dim item = TreeViewLoadProjects.SelectedItem
 
             If item.GetType.ToString.Contains("File") Then
-                Dim s As FileAttributes = IO.File.GetAttributes(item.path)
+                Dim attr As FileAttributes = IO.File.GetAttributes(item.path)
 
-                If s.ToString = "ReadOnly" Then
+                If attr.ToString = "ReadOnly" Then
                     Dim mm As New MessageWindow("Unblock_ReadOnly", "")
                     mm.ShowDialog()
 
@@ -321,10 +311,10 @@ Partial Public Class NewProjectWindow
             Dim item = TreeViewLoadProjects.SelectedItem
 
             If item.GetType.ToString.Contains("File") Then
-                Dim s As FileAttributes = IO.File.GetAttributes(item.path)
+                Dim attr As FileAttributes = IO.File.GetAttributes(item.path)
 
                 ' Locks any file that is not read-only yet, with ReadOnly as its only flag.
-                If Not s.HasFlag(FileAttributes.ReadOnly) Then
+                If Not attr.HasFlag(FileAttributes.ReadOnly) Then
                     IO.File.SetAttributes(item.path, FileAttributes.ReadOnly)
                     LoadDirAndProjects()
                 End If
