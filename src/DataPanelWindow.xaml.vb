@@ -61,10 +61,10 @@ Public Class DataPanelWindow
             If EditSubName.Text = "" Then ImageSubNode.Source = Nothing
 
             If Startdate = Nothing Then Calendar1TextBlock.Text = ""
-            If Startdate <> Nothing Then Calendar1TextBlock.Text = Format$(Startdate, My.Settings.DateFormat).ToString
+            If Startdate <> Nothing Then Calendar1TextBlock.Text = Format$(Startdate, My.Settings.DateFormat)
 
             If CloseDate = Nothing Then Calendar2TextBlock.Text = ""
-            If CloseDate <> Nothing Then Calendar2TextBlock.Text = Format$(CloseDate, My.Settings.DateFormat).ToString
+            If CloseDate <> Nothing Then Calendar2TextBlock.Text = Format$(CloseDate, My.Settings.DateFormat)
 
             'True Name and Surname is owner user after leaving Belvalix
             If MainWindow.ListOfUsers.Where(Function(cust) cust.NewUserNameAndSurname = Owner).Count = 0 Then
@@ -120,7 +120,7 @@ Public Class DataPanelWindow
 
             CaActionTextBox.Text = CaDescription
             If CaImplementedDate = Nothing Then CaCalendarTextBlock.Text = ""
-            If CaImplementedDate <> Nothing Then CaCalendarTextBlock.Text = Format$(CaImplementedDate, My.Settings.DateFormat).ToString
+            If CaImplementedDate <> Nothing Then CaCalendarTextBlock.Text = Format$(CaImplementedDate, My.Settings.DateFormat)
 
             CauseMechImageNameLabel.Content = CauseMechImg
             CauseMechActionTextBox.Text = CauseMechDescription
@@ -362,7 +362,7 @@ Public Class DataPanelWindow
                 Exit Sub
             End If
         End If
-        Calendar1TextBlock.Text = Format$(calendar1.SelectedDate, My.Settings.DateFormat).ToString
+        Calendar1TextBlock.Text = Format$(calendar1.SelectedDate, My.Settings.DateFormat)
         calendar1.Visibility = Visibility.Hidden
         Calendar1Button.IsChecked = False
     End Sub
@@ -381,7 +381,7 @@ Public Class DataPanelWindow
                 Exit Sub
             End If
         End If
-        Calendar2TextBlock.Text = Format$(calendar2.SelectedDate, My.Settings.DateFormat).ToString
+        Calendar2TextBlock.Text = Format$(calendar2.SelectedDate, My.Settings.DateFormat)
         calendar2.Visibility = Visibility.Hidden
         Calendar2Button.IsChecked = False
     End Sub
@@ -389,7 +389,7 @@ Public Class DataPanelWindow
     ''' The corrective action date has no range check.
     ''' </summary>
     Private Sub CaCalendar1_SelectedDatesChanged(sender As Object, e As SelectionChangedEventArgs) Handles CaCalendar1.SelectedDatesChanged
-        CaCalendarTextBlock.Text = Format$(CaCalendar1.SelectedDate, My.Settings.DateFormat).ToString
+        CaCalendarTextBlock.Text = Format$(CaCalendar1.SelectedDate, My.Settings.DateFormat)
         CaCalendar1.Visibility = Visibility.Hidden
         CaCalendarButton.IsChecked = False
     End Sub
@@ -431,7 +431,7 @@ Public Class DataPanelWindow
                 Exit Sub
             End If
         End If
-        WrikeCalendar1TextBlock.Text = Format$(Wrikecalendar1.SelectedDate, My.Settings.DateFormat).ToString
+        WrikeCalendar1TextBlock.Text = Format$(Wrikecalendar1.SelectedDate, My.Settings.DateFormat)
         Wrikecalendar1.Visibility = Visibility.Hidden
         WrikeCalendar1Button.IsChecked = False
     End Sub
@@ -446,7 +446,7 @@ Public Class DataPanelWindow
                 Exit Sub
             End If
         End If
-        WrikeCalendar2TextBlock.Text = Format$(Wrikecalendar2.SelectedDate, My.Settings.DateFormat).ToString
+        WrikeCalendar2TextBlock.Text = Format$(Wrikecalendar2.SelectedDate, My.Settings.DateFormat)
         Wrikecalendar2.Visibility = Visibility.Hidden
         WrikeCalendar2Button.IsChecked = False
     End Sub
@@ -456,7 +456,6 @@ Public Class DataPanelWindow
     ''' </summary>
     Private Sub EditPriority_Click(sender As Object, e As RoutedEventArgs) Handles EditPriority.Click
         Try
-            Dim img2 As New Image
             Dim ImageStatus As New BitmapImage
             ImagePriority.Source = ImageStatus
             Select Case sender.content
@@ -619,13 +618,13 @@ Public Class DataPanelWindow
 
     Private Sub WrikeEditOwnerComboBox_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles WrikeEditOwnerComboBox.SelectionChanged
         Try
-            Dim IsCurrentCombo = WrikeEditOwnerComboBox.SelectedItem
+            Dim SelectedOwner = WrikeEditOwnerComboBox.SelectedItem
 
             ' Both the Tag and the list id keep their JSON quotes, so they compare equal. No
             ' selection, no match or a duplicate id throws, and the catch leaves the avatar as it
             ' was.
             Dim Avatar = (From x In WrikeContactList
-                          Where x.id = IsCurrentCombo.tag).SingleOrDefault
+                          Where x.id = SelectedOwner.tag).SingleOrDefault
             Dim AvatarPath = Avatar.path
             If AvatarPath <> "" Then
                 Dim WrikeAvatar As New BitmapImage(New Uri(AvatarPath))
@@ -693,23 +692,22 @@ Public Class DataPanelWindow
             ' Cancelling the file dialog leaves FileName empty.
             If MyOpenFileDialog.FileName = "" Then Exit Sub
 
-            Dim FilePath = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName
-            Dim CauseImg As IEnumerable(Of String) = Directory.EnumerateFiles(FilePath, "*.*", SearchOption.AllDirectories)
+            Dim PictureFiles As IEnumerable(Of String) = Directory.EnumerateFiles(ProjectDir, "*.*", SearchOption.AllDirectories)
             ' The stored name is prefixed with the count of all files under the project picture
             ' folder, including subfolders. For example, 3 files and pump.jpg give "_mech_3
             ' pump.jpg".
-            Dim ItemNo As String = "_mech_" & CauseImg.Count & " " & MyOpenFileDialog.SafeFileName
-            If IO.File.Exists(ProjectDir & "\" & ItemNo) Then
+            Dim PictureName As String = "_mech_" & PictureFiles.Count & " " & MyOpenFileDialog.SafeFileName
+            If IO.File.Exists(ProjectDir & "\" & PictureName) Then
                 Dim MyDialog As New MessageWindow("ProjectImageAddErr1", "")
                 MyDialog.ShowDialog()
                 Exit Sub
             End If
 
-            IO.File.Copy(MyOpenFileDialog.FileName, ProjectDir & "\" & ItemNo)
+            IO.File.Copy(MyOpenFileDialog.FileName, ProjectDir & "\" & PictureName)
 
             Dim myitems As BitmapImage = New BitmapImage
             myitems.BeginInit()
-            myitems.UriSource = New Uri(MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & ItemNo, UriKind.RelativeOrAbsolute)
+            myitems.UriSource = New Uri(ProjectDir & "\" & PictureName, UriKind.RelativeOrAbsolute)
             ' OnLoad reads the whole file during EndInit and releases it. This lets the delete
             ' button remove the file while it is displayed.
             myitems.CacheOption = BitmapCacheOption.OnLoad
@@ -718,7 +716,7 @@ Public Class DataPanelWindow
             CauseMechanismImageImage.Source = myitems
             ' Only the label changes here. The cause itself receives the name when editing is
             ' finished.
-            CauseMechImageNameLabel.Content = ItemNo
+            CauseMechImageNameLabel.Content = PictureName
 
 
         Catch ex As Exception
@@ -736,7 +734,7 @@ Public Class DataPanelWindow
     Private Sub DeleteMechanismImageButton_Click(sender As Object, e As RoutedEventArgs) Handles DeleteMechanismImageButton.Click
         Try
 
-            Dim PictureDir As String = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & CauseMechImageNameLabel.Content
+            Dim PicturePath As String = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & CauseMechImageNameLabel.Content
 
             Dim MyDialog As New MessageWindow("ProjectInfoMessage1", CauseMechImageNameLabel.Content)
             MyDialog.ShowDialog()
@@ -744,12 +742,11 @@ Public Class DataPanelWindow
 
             ' When the file is already gone, nothing is cleared and the label and cause keep the
             ' name.
-            If Not System.IO.File.Exists(PictureDir) Then
+            If Not System.IO.File.Exists(PicturePath) Then
                 Exit Sub
             End If
 
-            System.IO.File.Delete(PictureDir)
-            'METHOD1 TO DELETE CONTENT AT TREEVIEW
+            System.IO.File.Delete(PicturePath)
 
             For Each obj In MainWindow.GroupFamilies
                 For Each MyFamily As Family In obj
@@ -777,11 +774,11 @@ Public Class DataPanelWindow
     ''' ignored.
     ''' </summary>
     Private Sub CauseMechanismImageImage_MouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles CauseMechanismImageImage.MouseLeftButtonDown
-        Dim PictureDir As String = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & CauseMechImageNameLabel.Content
+        Dim PicturePath As String = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & CauseMechImageNameLabel.Content
         Try
             If e.ClickCount = 2 Then
-                If System.IO.File.Exists(PictureDir) Then
-                    Process.Start("C:\windows\system32\rundll32.exe", "C:\WINDOWS\System32\shimgvw.dll,ImageView_Fullscreen " & PictureDir)
+                If System.IO.File.Exists(PicturePath) Then
+                    Process.Start("C:\windows\system32\rundll32.exe", "C:\WINDOWS\System32\shimgvw.dll,ImageView_Fullscreen " & PicturePath)
                 End If
             End If
         Catch
@@ -795,8 +792,8 @@ Public Class DataPanelWindow
             If Not e.Source.GetType.ToString.Contains("TabControl") Then Exit Sub
             Select Case FiveWhyTab.SelectedItem.name
                 Case "RootCauseMechanismTab"
-                    Dim PictureDir As String = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & CauseMechImageNameLabel.Content
-                    If Not IO.File.Exists(PictureDir) Then
+                    Dim PicturePath As String = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName & "\" & CauseMechImageNameLabel.Content
+                    If Not IO.File.Exists(PicturePath) Then
                         ' If the stored picture file no longer exists, the name is cleared. Saving
                         ' afterwards then writes an empty image name to the cause.
                         Me.CauseMechImageNameLabel.Content = ""
@@ -835,7 +832,7 @@ Public Class DataPanelWindow
             ' The header uses the token stored in settings, passed through MainWindow.Decode.
             Dim token = DirectCast(Application.Current.Windows(0), MainWindow).Decode(My.Settings.WrikeToken)
 
-            Dim request = DirectCast(WebRequest.CreateHttp("https://www.wrike.com/api/v4/contacts"), HttpWebRequest)
+            Dim request = WebRequest.CreateHttp("https://www.wrike.com/api/v4/contacts")
             request.Method = "GET"
             request.Headers.Add("Authorization", "Bearer " & token)
 
