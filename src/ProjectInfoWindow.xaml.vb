@@ -39,7 +39,7 @@ Public Class ProjectInfoWindow
             ' Comparing a Date with Nothing compares it to the default Date value, so an unset
             ' creation date shows as empty text.
             If dm.NewBelvalixProject.ProjectCreationDate <> Nothing Then
-                CreationDateTextBlox.Text = Format(dm.NewBelvalixProject.ProjectCreationDate, My.Settings.DateFormat).ToString
+                CreationDateTextBlox.Text = Format(dm.NewBelvalixProject.ProjectCreationDate, My.Settings.DateFormat)
             Else
                 CreationDateTextBlox.Text = ""
             End If
@@ -265,9 +265,9 @@ Public Class ProjectInfoWindow
                     ' The list is rebuilt from disk on every visit to the tab, so files added
                     ' outside the dialog also appear.
                     ProjectImagesDataGrid.Items.Clear()
-                    Dim my_root As [String] = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName
+                    Dim my_root As String = MainWindow.AppPath & "\System\Pictures\" & MainWindow.CurrentProjectName
                     Dim filesList As IEnumerable(Of String) = Directory.EnumerateFiles(my_root, "*.*", SearchOption.AllDirectories)
-                    For Each file As [String] In filesList
+                    For Each file As String In filesList
                         ' Cuts off the root plus its trailing backslash: with a 23-character root,
                         ' Substring(24) turns "...\P1\Nok_a.jpg" into "Nok_a.jpg". Files in
                         ' subfolders keep their relative path, such as "sub\x.jpg".
