@@ -346,7 +346,6 @@ Public Class MessageWindow
     ''' captions set here replace the XAML ones.
     ''' </summary>
     Public Sub Languages(ms As String, param As String)
-        Dim MainApp As MainWindow = Application.Current.Windows(0)
         ' Holds the detail sentence appended to the fixed text. Only the RegistrationNOK branch
         ' assigns it.
         Dim en As String
