@@ -177,7 +177,7 @@ Class MainWindow
     End Sub
 
     Private Function WrikeRequest(address As String, method As String, params As String) As JObject
-        Dim request = DirectCast(Net.WebRequest.Create("https://www.wrike.com/api/v4" & address), Net.HttpWebRequest)
+        Dim request = Net.WebRequest.CreateHttp("https://www.wrike.com/api/v4" & address)
         request.Method = method
         request.Headers.Add("Authorization", "Bearer " & Decode(My.Settings.WrikeToken))
         If params <> "" Then
